@@ -11,11 +11,11 @@ Public Class Form1
     (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As VariantType) As Integer
 
     Private Declare Auto Function FindWindow Lib "user32" _
-    (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
+    (<MarshalAs(UnmanagedType.LPTStr)> ByVal lpClassName As String, <MarshalAs(UnmanagedType.LPTStr)> ByVal lpWindowName As String) As Integer
 
     Private Declare Auto Function FindWindowEx Lib "user32" _
     (ByVal hwndParent As Integer, ByVal hwndChildAfter As Integer, _
-    ByVal lpszClass As String, ByVal lpszWindow As String) As Integer
+    <MarshalAs(UnmanagedType.LPTStr)> ByVal lpszClass As String, <MarshalAs(UnmanagedType.LPTStr)> ByVal lpszWindow As String) As Integer
 
     Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As Integer
 
