@@ -8,9 +8,10 @@ Public Class IconsTests
             {"DESKTOP_ICONS", icons}, {"LD_LIBRARY_PATH", Path.Combine(Root, "stubs/user32")}}, lines)
     End Function
 
+    ' The position lines printed so far; Mono and GTK may print warnings among them.
     Private Shared Function Snapshot(lines As List(Of String)) As String()
         SyncLock lines
-            Return lines.ToArray()
+            Return lines.Where(Function(l) l.StartsWith("icon ")).ToArray()
         End SyncLock
     End Function
 
@@ -34,7 +35,7 @@ Public Class IconsTests
             If Snapshot(lines).Length >= count Then Return
             Thread.Sleep(100)
         Next
-        Throw New TimeoutException(String.Join(vbLf, Snapshot(lines)))
+        Throw New TimeoutException(String.Join(vbLf, lines.ToArray()))
     End Sub
 
     <Fact>
@@ -48,7 +49,7 @@ Public Class IconsTests
             Dim phase = i * 2 * PI / 4
             Dim x As Integer = Math.Cos(phase) * W * 3 / 8 + W / 2 - 30
             Dim y As Integer = Math.Sin(phase) * H * 3 / 8 + H / 2 - 50
-            Assert.Equal($"icon {i} {x} {y}", lines(i))
+            Assert.Equal($"icon {i} {x} {y}", Snapshot(lines)(i))
         Next
     End Sub
 
@@ -87,6 +88,6 @@ Public Class IconsTests
             Assert.False(proc.HasExited)
             proc.Kill()
         End Using
-        Assert.Empty(lines)
+        Assert.DoesNotContain(lines, Function(l) l.StartsWith("icon") OrElse l.Contains("Exception"))
     End Sub
 End Class
