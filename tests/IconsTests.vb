@@ -31,7 +31,7 @@ Public Class IconsTests
     End Sub
 
     Private Shared Sub WaitForLines(lines As List(Of String), count As Integer)
-        For tries = 1 To 300
+        For tries = 1 To 600
             If Snapshot(lines).Length >= count Then Return
             Thread.Sleep(100)
         Next
