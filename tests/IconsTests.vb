@@ -20,7 +20,7 @@ Public Class IconsTests
         Thread.Sleep(300)
         Dim seen = Snapshot(lines)
         Dim first = Array.FindLastIndex(seen, seen.Length - n, Function(l) l.StartsWith("icon 0 "))
-        Return seen.Skip(first).Take(n).Select(Function(l) New Point(CInt(l.Split(" "c)(2)), CInt(l.Split(" "c)(3)))).ToArray()
+        Return seen.Skip(first).Take(n).Select(Function(l) l.Split(" "c)).Select(Function(p) New Point(CInt(p(2)), CInt(p(3)))).ToArray()
     End Function
 
     Private Shared Sub Click()
@@ -45,11 +45,12 @@ Public Class IconsTests
             WaitForLines(lines, 4)
             proc.Kill()
         End Using
+        Dim seen = Snapshot(lines)
         For i = 0 To 3
             Dim phase = i * 2 * PI / 4
             Dim x As Integer = Math.Cos(phase) * W * 3 / 8 + W / 2 - 30
             Dim y As Integer = Math.Sin(phase) * H * 3 / 8 + H / 2 - 50
-            Assert.Equal($"icon {i} {x} {y}", Snapshot(lines)(i))
+            Assert.Equal($"icon {i} {x} {y}", seen(i))
         Next
     End Sub
 
