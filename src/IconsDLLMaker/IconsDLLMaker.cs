@@ -22,9 +22,10 @@ public class IconsDLLMaker
                 {
                     // Each PNG becomes a separate resource switch forwarded to the underlying C#
                     // compiler; the leading space keeps switches apart when the builder is
-                    // appended to the argument string.
-                    sb.Append(" -sharp-args:-resource:");
+                    // appended to the argument string, and the quotes keep a name with spaces whole.
+                    sb.Append(" \"-sharp-args:-resource:");
                     sb.Append(Path.GetFileName(file));
+                    sb.Append("\"");
                 }
             }
             Process proc = new Process();
