@@ -21,7 +21,7 @@ Public Class Form1
 
     Private m_lCount As Integer
 
-    Private Const LVM_GETTITEMCOUNT As Long = &H1004
+    Private Const LVM_GETITEMCOUNT As Long = &H1004
     Private Const LVM_SETITEMPOSITION As Long = &H100F
     Private Const LVM_ARRANGE As Int32 = &H1016
     Private Const LVM_GETITEMPOSITION As Long = &H1010
@@ -55,12 +55,12 @@ Public Class Form1
         Me.Location = New Point(-1000, 0)
         k = GetSysLV()
         ' The count is read once at load, so icons added later are not moved.
-        m_lCount = SendMessage(k, LVM_GETTITEMCOUNT, 0, vbEmpty)
+        m_lCount = SendMessage(k, LVM_GETITEMCOUNT, 0, vbEmpty)
 
         Randomize()
         speed = 0.06667
 
-        For i = 0 To SendMessage(GetSysLV(), LVM_GETTITEMCOUNT, 0, vbEmpty) Step 1
+        For i = 0 To SendMessage(GetSysLV(), LVM_GETITEMCOUNT, 0, vbEmpty) Step 1
             ' Per-icon factor in [1.5, 4.5). Pattern 4 divides by it so each icon bounces at its
             ' own rate.
             myRand(i) = Rnd() * 3 + 1.5
