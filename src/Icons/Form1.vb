@@ -28,34 +28,34 @@ Public Class Form1
     Private Const PI As Double = 3.14159
 
     Private Function GetSysLV() As Integer
-        Dim s1 As Integer
-        s1 = FindWindow("Progman", vbNullString)
-        s1 = FindWindowEx(s1, 0, "SHELLDLL_defVIEW", vbNullString)
-        Return FindWindowEx(s1, 0, "SysListView32", vbNullString)
+        Dim hwnd As Integer
+        hwnd = FindWindow("Progman", vbNullString)
+        hwnd = FindWindowEx(hwnd, 0, "SHELLDLL_defVIEW", vbNullString)
+        Return FindWindowEx(hwnd, 0, "SysListView32", vbNullString)
     End Function
 
     Private speed
     Private myRand(1000) As Double
     Private clickable As Boolean
-    Private direction
-    Private number
+    Private pattern
+    Private phase
 
-    Private myNumber
+    Private angle
     ''' <summary>
     ''' Pixel position for each icon. Each tick packs it as x + y * 65536, with x in the low word
     ''' and y in the high word, which is the form LVM_SETITEMPOSITION expects.
     ''' </summary>
-    Private num1, num2 As Integer
+    Private iconX, iconY As Integer
 
     Private m_udtPoint() As POINTAPI
 
-    Dim k As Integer
+    Dim hwndListView As Integer
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Location = New Point(-1000, 0)
-        k = GetSysLV()
+        hwndListView = GetSysLV()
         ' The count is read once at load, so icons added later are not moved.
-        m_lCount = SendMessage(k, LVM_GETITEMCOUNT, 0, vbEmpty)
+        m_lCount = SendMessage(hwndListView, LVM_GETITEMCOUNT, 0, vbEmpty)
 
         Randomize()
         speed = 0.06667
@@ -66,9 +66,9 @@ Public Class Form1
             myRand(i) = Rnd() * 3 + 1.5
         Next
 
-        number = 0
+        phase = 0
         clickable = True
-        direction = 0
+        pattern = 0
 
         Timer1.Enabled = True
     End Sub
@@ -81,79 +81,79 @@ Public Class Form1
 
             ' Icons are spaced 2π / m_lCount apart along the same path, so they stay evenly spread
             ' as the phase grows.
-            myNumber = (i + number) * 2 * PI / m_lCount
+            angle = (i + phase) * 2 * PI / m_lCount
 
-            If direction = 0 Then
+            If pattern = 0 Then
 
                 ' Circle Layout
-                num1 = Math.Cos(myNumber) * Screen.PrimaryScreen.WorkingArea.Width * 3 / 8 + Screen.PrimaryScreen.WorkingArea.Width / 2 - 30
-                num2 = Math.Sin(myNumber) * Screen.PrimaryScreen.WorkingArea.Height * 3 / 8 + Screen.PrimaryScreen.WorkingArea.Height / 2 - 50
+                iconX = Math.Cos(angle) * Screen.PrimaryScreen.WorkingArea.Width * 3 / 8 + Screen.PrimaryScreen.WorkingArea.Width / 2 - 30
+                iconY = Math.Sin(angle) * Screen.PrimaryScreen.WorkingArea.Height * 3 / 8 + Screen.PrimaryScreen.WorkingArea.Height / 2 - 50
 
-            ElseIf direction = 1 Then
+            ElseIf pattern = 1 Then
 
                 ' swirl
-                Dim xxx = Math.Sin(2 * myNumber) * 400
+                Dim radius = Math.Sin(2 * angle) * 400
                 ' Polar rose r = sin(2θ) * 400, which has four petals.
-                Dim rot = myNumber
-                num1 = xxx * Math.Cos(rot) + Screen.PrimaryScreen.WorkingArea.Width / 2 - 30
-                num2 = xxx * Math.Sin(rot) + Screen.PrimaryScreen.WorkingArea.Height / 2 - 50
+                Dim rot = angle
+                iconX = radius * Math.Cos(rot) + Screen.PrimaryScreen.WorkingArea.Width / 2 - 30
+                iconY = radius * Math.Sin(rot) + Screen.PrimaryScreen.WorkingArea.Height / 2 - 50
 
-            ElseIf direction = 2 Then
+            ElseIf pattern = 2 Then
 
                 ' Icons are spread evenly across the width; for example, 10 icons on 1920 px sit
                 ' 192 px apart.
-                num1 = i / m_lCount * Screen.PrimaryScreen.WorkingArea.Width / 1 + 20
-                num2 = Math.Sin(myNumber) * Screen.PrimaryScreen.WorkingArea.Height / 3 + Screen.PrimaryScreen.WorkingArea.Height / 2 - 40
+                iconX = i / m_lCount * Screen.PrimaryScreen.WorkingArea.Width / 1 + 20
+                iconY = Math.Sin(angle) * Screen.PrimaryScreen.WorkingArea.Height / 3 + Screen.PrimaryScreen.WorkingArea.Height / 2 - 40
 
-            ElseIf direction = 3 Then
+            ElseIf pattern = 3 Then
 
-                Dim xxx = Math.Sin(3 * myNumber / 2) * Screen.PrimaryScreen.WorkingArea.Height / 2
-                Dim rot = myNumber / 2
-                num1 = xxx * Math.Cos(rot) + Screen.PrimaryScreen.WorkingArea.Width / 2 - 30
-                num2 = xxx * Math.Sin(rot) + Screen.PrimaryScreen.WorkingArea.Height / 2 + 20
+                Dim radius = Math.Sin(3 * angle / 2) * Screen.PrimaryScreen.WorkingArea.Height / 2
+                Dim rot = angle / 2
+                iconX = radius * Math.Cos(rot) + Screen.PrimaryScreen.WorkingArea.Width / 2 - 30
+                iconY = radius * Math.Sin(rot) + Screen.PrimaryScreen.WorkingArea.Height / 2 + 20
 
-            ElseIf direction = 4 Then
+            ElseIf pattern = 4 Then
 
-                num1 = i / m_lCount * Screen.PrimaryScreen.WorkingArea.Width / 1 + 20
-                num2 = -1 * Math.Abs(Math.Sin(myNumber * m_lCount / myRand(i))) * Screen.PrimaryScreen.WorkingArea.Height / 2 + Screen.PrimaryScreen.WorkingArea.Height / 1.33 - 40
+                iconX = i / m_lCount * Screen.PrimaryScreen.WorkingArea.Width / 1 + 20
+                iconY = -1 * Math.Abs(Math.Sin(angle * m_lCount / myRand(i))) * Screen.PrimaryScreen.WorkingArea.Height / 2 + Screen.PrimaryScreen.WorkingArea.Height / 1.33 - 40
 
-            ElseIf direction = 5 Then
+            ElseIf pattern = 5 Then
 
                 ' Sines at a 1:2 frequency on x and y trace a figure eight.
-                num1 = Math.Sin(myNumber) * Screen.PrimaryScreen.WorkingArea.Width / 3 + Screen.PrimaryScreen.WorkingArea.Width / 2
-                num2 = Math.Sin(2 * myNumber) * Screen.PrimaryScreen.WorkingArea.Height / 3 + Screen.PrimaryScreen.WorkingArea.Height / 2 - 50
+                iconX = Math.Sin(angle) * Screen.PrimaryScreen.WorkingArea.Width / 3 + Screen.PrimaryScreen.WorkingArea.Width / 2
+                iconY = Math.Sin(2 * angle) * Screen.PrimaryScreen.WorkingArea.Height / 3 + Screen.PrimaryScreen.WorkingArea.Height / 2 - 50
 
-            ElseIf direction = 6 Then
+            ElseIf pattern = 6 Then
 
-                num1 = Math.Cos(myNumber / 3) * Screen.PrimaryScreen.WorkingArea.Width / 3 + Screen.PrimaryScreen.WorkingArea.Width / 2 + 20
-                num2 = Math.Sin(myNumber) * Screen.PrimaryScreen.WorkingArea.Height / 3 + Screen.PrimaryScreen.WorkingArea.Height / 2 - 50
+                iconX = Math.Cos(angle / 3) * Screen.PrimaryScreen.WorkingArea.Width / 3 + Screen.PrimaryScreen.WorkingArea.Width / 2 + 20
+                iconY = Math.Sin(angle) * Screen.PrimaryScreen.WorkingArea.Height / 3 + Screen.PrimaryScreen.WorkingArea.Height / 2 - 50
 
             End If
 
             ' I need to set the position on each loop, otherwise it only moves a few big lumps
 
-            SendMessage(k, LVM_SETITEMPOSITION, i, num1 + num2 * 65536)
+            SendMessage(hwndListView, LVM_SETITEMPOSITION, i, iconX + iconY * 65536)
 
         Next
 
         ' Advancing the phase by 1 moves every icon into its neighbour's slot. At 0.06667 per 40
         ' ms tick that takes about 15 ticks, roughly 0.6 s.
-        number += speed
+        phase += speed
 
         ' The left button is polled every tick. clickable makes one press advance the pattern only
         ' once, however many ticks it is held.
         If GetAsyncKeyState(&H1) = 0 Then
             clickable = True
-            If number > 1000000 Then
-                number = 0
+            If phase > 1000000 Then
+                phase = 0
             End If
         Else
             If clickable Then
-                direction += 1
+                pattern += 1
 
                 ' Patterns run from 0 to 6 and wrap after the seventh.
-                If direction = 7 Then
-                    direction = 0
+                If pattern = 7 Then
+                    pattern = 0
                 End If
             End If
             clickable = False
