@@ -94,15 +94,14 @@ Public Class Form1
                 ' swirl
                 Dim radius = Math.Sin(2 * angle) * 400
                 ' Polar rose r = sin(2θ) * 400, which has four petals.
-                Dim rot = angle
-                iconX = radius * Math.Cos(rot) + Screen.PrimaryScreen.WorkingArea.Width / 2 - 30
-                iconY = radius * Math.Sin(rot) + Screen.PrimaryScreen.WorkingArea.Height / 2 - 50
+                iconX = radius * Math.Cos(angle) + Screen.PrimaryScreen.WorkingArea.Width / 2 - 30
+                iconY = radius * Math.Sin(angle) + Screen.PrimaryScreen.WorkingArea.Height / 2 - 50
 
             ElseIf pattern = 2 Then
 
                 ' Icons are spread evenly across the width; for example, 10 icons on 1920 px sit
                 ' 192 px apart.
-                iconX = i / m_lCount * Screen.PrimaryScreen.WorkingArea.Width / 1 + 20
+                iconX = i / m_lCount * Screen.PrimaryScreen.WorkingArea.Width + 20
                 iconY = Math.Sin(angle) * Screen.PrimaryScreen.WorkingArea.Height / 3 + Screen.PrimaryScreen.WorkingArea.Height / 2 - 40
 
             ElseIf pattern = 3 Then
@@ -114,7 +113,7 @@ Public Class Form1
 
             ElseIf pattern = 4 Then
 
-                iconX = i / m_lCount * Screen.PrimaryScreen.WorkingArea.Width / 1 + 20
+                iconX = i / m_lCount * Screen.PrimaryScreen.WorkingArea.Width + 20
                 iconY = -1 * Math.Abs(Math.Sin(angle * m_lCount / myRand(i))) * Screen.PrimaryScreen.WorkingArea.Height / 2 + Screen.PrimaryScreen.WorkingArea.Height / 1.33 - 40
 
             ElseIf pattern = 5 Then
