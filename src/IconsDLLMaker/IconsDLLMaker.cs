@@ -29,9 +29,8 @@ public class IconsDLLMaker
                 }
             }
             Process proc = new Process();
-            StringMaker printMaker = CobraImp._printStringMaker;
-            string args = "icons.cobra -out:icons.dll -t:lib " + CobraImp._printStringMaker.MakeString((object)sb);
-            CobraImp.PrintLine(printMaker.MakeString((object)CobraCore.RunCobraExe(args, ref proc)));
+            string args = "icons.cobra -out:icons.dll -t:lib " + CobraImp._printStringMaker.MakeString(sb);
+            CobraImp.PrintLine(CobraImp._printStringMaker.MakeString(CobraCore.RunCobraExe(args, ref proc)));
         }
         catch
         {
@@ -40,9 +39,5 @@ public class IconsDLLMaker
             CobraCore.PrintDebuggingTips();
             throw;
         }
-    }
-
-    public IconsDLLMaker()
-    {
     }
 }
